@@ -73,7 +73,7 @@ Partial Public Class Inventory_SearchMaterials
         requestFormID = Request.QueryString("requestFormID")
         If IsNumeric(Request.QueryString("documentTypeID")) Then documentTypeID = Request.QueryString("documentTypeID")
         If IsNumeric(Request.QueryString("RequestDocumentTypeID")) Then RequestDocumentTypeID = Request.QueryString("RequestDocumentTypeID")
-        If IsNumeric(Request.QueryString("TranferDocumentTypeID")) Then RequestDocumentTypeID = Request.QueryString("TranferDocumentTypeID")
+        If IsNumeric(Request.QueryString("TranferDocumentTypeID")) Then TranferDocumentTypeID = Request.QueryString("TranferDocumentTypeID")
         If IsNumeric(Request.QueryString("DocumentShopID")) Then documentShopID = Request.QueryString("DocumentShopID")
         If IsNumeric(Request.QueryString("DocumentID")) Then documentID = Request.QueryString("DocumentID")
 
