@@ -17,27 +17,13 @@ Namespace ClsWebInventory
 
         ''' <summary>The shops that are inventories, into shopList; False with the reason in result when they can't be read.</summary>
         Public Shared Function InventoryDefault(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffRoleID As Integer, ByVal shopList As List(Of Shop_Data), ByRef result As String) As Boolean
-            Try
-                For Each row As DataRow In objDB.List("SELECT ShopID, ShopName FROM shop_data WHERE IsInventory = 1 ORDER BY ShopID", objCnn).Rows
-                    shopList.Add(New Shop_Data With {.ShopID = row("ShopID"), .ShopName = row("ShopName")})
-                Next
-                Return True
-            Catch ex As Exception
-                result = ex.Message
-                Return False
-            End Try
+            Return objDB.Fill("SELECT ShopID, ShopName FROM shop_data WHERE IsInventory = 1 ORDER BY ShopID", objCnn, shopList, Function(row) New Shop_Data With {.ShopID = row("ShopID"), .ShopName = row("ShopName")}, result)
         End Function
 
         ''' <summary>The servers and databases through which a shop is reached.</summary>
         Public Shared Function GetIPConnection(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection, ByVal shopID As Integer, ByRef result As String) As List(Of IPConnection_Data)
             Dim connections As New List(Of IPConnection_Data)
-            Try
-                For Each row As DataRow In objDB.List("SELECT IPConnection, DatabaseName FROM shop_ipconnection WHERE ShopID = @p0", objCnn, shopID).Rows
-                    connections.Add(New IPConnection_Data With {.IPConnection = row("IPConnection"), .DatabaseName = row("DatabaseName")})
-                Next
-            Catch ex As Exception
-                result = ex.Message
-            End Try
+            objDB.Fill("SELECT IPConnection, DatabaseName FROM shop_ipconnection WHERE ShopID = @p0", objCnn, connections, Function(row) New IPConnection_Data With {.IPConnection = row("IPConnection"), .DatabaseName = row("DatabaseName")}, result, shopID)
             Return connections
         End Function
 

@@ -100,8 +100,8 @@ Namespace POSInventoryPOROModule
         End Function
 
         Private Function LoadHeader(ByVal sql As String, ByVal id As Integer, ByVal shopID As Integer, ByRef loadedID As Integer, ByRef loadedShopID As Integer, ByRef result As String) As Boolean
-            Dim rows As DataRowCollection = Nothing
-            If Not Read(sql, rows, result, id, shopID) Then Return False
+            Dim rows As New List(Of DataRow)
+            If Not objDB.Fill(sql, objCnn, rows, Function(row) row, result, id, shopID) Then Return False
             If rows.Count = 0 Then
                 result = "No row " & id & " of shop " & shopID
                 Return False
@@ -112,40 +112,15 @@ Namespace POSInventoryPOROModule
         End Function
 
         Private Function ReadGroups(ByVal sql As String, ByVal groupList As List(Of ListMaterialGroup_Data), ByRef result As String) As Boolean
-            Dim rows As DataRowCollection = Nothing
-            If Not Read(sql, rows, result) Then Return False
-            For Each row As DataRow In rows
-                groupList.Add(New ListMaterialGroup_Data With {.MaterialGroupID = row("MaterialGroupID"), .MaterialGroupName = row("MaterialGroupName")})
-            Next
-            Return True
+            Return objDB.Fill(sql, objCnn, groupList, Function(row) New ListMaterialGroup_Data With {.MaterialGroupID = row("MaterialGroupID"), .MaterialGroupName = row("MaterialGroupName")}, result)
         End Function
 
         Private Function ReadDepts(ByVal sql As String, ByVal materialGroupID As Integer, ByVal deptList As List(Of ListMaterialDept_Data), ByRef result As String) As Boolean
-            Dim rows As DataRowCollection = Nothing
-            If Not Read(sql, rows, result, materialGroupID) Then Return False
-            For Each row As DataRow In rows
-                deptList.Add(New ListMaterialDept_Data With {.MaterialDeptID = row("MaterialDeptID"), .MaterialDeptName = row("MaterialDeptName")})
-            Next
-            Return True
+            Return objDB.Fill(sql, objCnn, deptList, Function(row) New ListMaterialDept_Data With {.MaterialDeptID = row("MaterialDeptID"), .MaterialDeptName = row("MaterialDeptName")}, result, materialGroupID)
         End Function
 
         Private Function ReadMaterials(ByVal condition As String, ByVal value As Object, ByVal materialList As List(Of ListMaterialDetail_Data), ByRef result As String) As Boolean
-            Dim rows As DataRowCollection = Nothing
-            If Not Read(MaterialColumns & condition & " ORDER BY MaterialCode", rows, result, value) Then Return False
-            For Each row As DataRow In rows
-                materialList.Add(New ListMaterialDetail_Data With {.MaterialID = row("MaterialID"), .MaterialCode = row("MaterialCode"), .MaterialName = row("MaterialName"), .MaterialTypeID = row("MaterialTypeID"), .AddUnitLargeID = row("AddUnitLargeID")})
-            Next
-            Return True
-        End Function
-
-        Private Function Read(ByVal sql As String, ByRef rows As DataRowCollection, ByRef result As String, ByVal ParamArray values() As Object) As Boolean
-            Try
-                rows = objDB.List(sql, objCnn, values).Rows
-                Return True
-            Catch ex As Exception
-                result = ex.Message
-                Return False
-            End Try
+            Return objDB.Fill(MaterialColumns & condition & " ORDER BY MaterialCode", objCnn, materialList, Function(row) New ListMaterialDetail_Data With {.MaterialID = row("MaterialID"), .MaterialCode = row("MaterialCode"), .MaterialName = row("MaterialName"), .MaterialTypeID = row("MaterialTypeID"), .AddUnitLargeID = row("AddUnitLargeID")}, result, value)
         End Function
 
     End Class
