@@ -39,7 +39,7 @@ Namespace POSMySQL.POSControl
             Return table
         End Function
 
-        ''' <summary>Adds an item a row of the query to list and returns True, or returns False with the reason in result.</summary>
+        ''' <summary>Adds to list one item for each row of the query and returns True, or returns False with the reason in result.</summary>
         Public Function Fill(Of T)(ByVal sql As String, ByVal cnn As MySqlConnection, ByVal list As List(Of T), ByVal item As Func(Of DataRow, T), ByRef result As String, ByVal ParamArray values() As Object) As Boolean
             Try
                 For Each row As DataRow In Me.List(sql, cnn, values).Rows
