@@ -38,6 +38,6 @@ CREATE TABLE document_template LIKE pos_shop.document_template;
 CREATE TABLE materialgroup LIKE pos_shop.materialgroup;
 CREATE TABLE materialdept LIKE pos_shop.materialdept;
 CREATE TABLE materials LIKE pos_shop.materials;
-INSERT INTO materialgroup VALUES (1, 'HQ stock');
+INSERT INTO materialgroup VALUES (1, 'HQ stock'), (2, 'HQ packaging');
 INSERT INTO materialdept VALUES (1, 1, 'Dry goods');
 INSERT INTO materials VALUES (1, 'HQ001', 'Jasmine rice', 1, 1, 6, 0), (2, 'HQ002', 'Palm sugar', 1, 1, 7, 0);

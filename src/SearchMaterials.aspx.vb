@@ -662,6 +662,10 @@ Partial Public Class Inventory_SearchMaterials
     Protected Sub ddlMaterialGroup_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlMaterialGroup.SelectedIndexChanged
         Dim resultTxt As String = ""
 
+        If checkConHQ = False Then
+            Exit Sub
+        End If
+
         If Request.QueryString("from") Is Nothing Then
 
             LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), resultTxt)

@@ -92,18 +92,21 @@ Public Class BranchRequestTests
     <Fact>
     Public Sub ListsHQsMaterials()
         Dim page As New Browser(Request)
-        Assert.Equal({"HQ stock"}, page.Options("ddlMaterialGroup"))
+        Assert.Equal({"HQ stock", "HQ packaging"}, page.Options("ddlMaterialGroup"))
         Assert.Equal({"HQ001", "HQ002"}, page.Codes())
     End Sub
 
     <Fact>
     Public Sub UnreachableHQSendsTheOpenerBack()
+        Dim opened As New Browser(Request)
         NameHQDatabase("pos_missing")
         Try
             Dim page As New Browser(Request)
             Assert.DoesNotContain("ddlMaterialGroup", page.Html)
             Assert.Contains("<span id=""msgResponse"">HQ's database can't be reached. Please try again later.</span>", page.Html)
             Assert.Contains("window.parent.opener.document.location.href='./RequestDocument.aspx?Action=2&LangID=2&StaffID=2&StaffRoleID=2&headHQOrBranch=1&DocumentTypeID=17&RequestDocumentTypeID=0&TranferDocumentTypeID=3&InvenID=2&DocumentID=1&DocumentShopID=1';window.close();", page.Html)
+            opened.Post("__EVENTTARGET", "ddlMaterialGroup", "ddlMaterialGroup", "2")
+            Assert.Contains("window.parent.opener.document.location.href='./RequestDocument.aspx?Action=2&", opened.Html)
         Finally
             NameHQDatabase("pos_hq")
         End Try
