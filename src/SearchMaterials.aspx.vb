@@ -280,7 +280,7 @@ Partial Public Class Inventory_SearchMaterials
         strList.Append("<th nowrap=""nowrap"" style=""width:20%;"">" & lh1 & "</th>")
         strList.Append(" <th nowrap=""nowrap"">" & lh2 & "</th>")
         strList.Append("</tr>")
-        strList.Append("<thead>")
+        strList.Append("</thead>")
         strList.Append("<tbody>")
 
         If objData.Count > 0 Then
