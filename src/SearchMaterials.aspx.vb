@@ -158,7 +158,13 @@ Partial Public Class Inventory_SearchMaterials
         End If
 
         If Not Request.Form("ddlDisplay") Is Nothing AndAlso IsNumeric(Request.Form("ddlDisplay")) Then
-            If Request.QueryString("from") Is Nothing Then
+            If ViewState("SearchCode") IsNot Nothing Then
+                If Request.QueryString("from") Is Nothing Then
+                    SearchMaterialByCodeAndName(docData, ViewState("SearchCode"))
+                Else
+                    SearchMaterialByCodeAndName(docDataTemplate, ViewState("SearchCode"))
+                End If
+            ElseIf Request.QueryString("from") Is Nothing Then
                 SearchMeterialByGroupAndDept(docData, CInt(ddlMaterialDept.SelectedValue))
             Else
                 SearchMeterialByGroupAndDept(docDataTemplate, CInt(ddlMaterialDept.SelectedValue))
@@ -550,6 +556,7 @@ Partial Public Class Inventory_SearchMaterials
     Sub SearchMeterialByGroupAndDept(ByVal docData As Document_Data, ByVal materialDept As Integer)
         Dim msg As String = ""
         Dim objList As New List(Of ListMaterialDetail_Data)
+        ViewState.Remove("SearchCode")
 
         Select Case documentTypeID
             Case 12 'manufacturing
@@ -566,6 +573,7 @@ Partial Public Class Inventory_SearchMaterials
     Sub SearchMeterialByGroupAndDept(ByVal docData As DocumentTemplate_Data, ByVal materialDept As Integer)
         Dim msg As String = ""
         Dim objList As New List(Of ListMaterialDetail_Data)
+        ViewState.Remove("SearchCode")
 
         Select Case documentTypeID
             Case 12 'manufacturing
@@ -583,6 +591,7 @@ Partial Public Class Inventory_SearchMaterials
     Sub SearchMaterialByCodeAndName(ByVal docData As Document_Data, ByVal searchCode As String)
         Dim msg As String = ""
         Dim objList As New List(Of ListMaterialDetail_Data)
+        ViewState("SearchCode") = searchCode
 
         Select Case documentTypeID
             Case 12 'manufacturing
@@ -612,6 +621,7 @@ Partial Public Class Inventory_SearchMaterials
     Sub SearchMaterialByCodeAndName(ByVal docData As DocumentTemplate_Data, ByVal searchCode As String)
         Dim msg As String = ""
         Dim objList As New List(Of ListMaterialDetail_Data)
+        ViewState("SearchCode") = searchCode
 
         Select Case documentTypeID
             Case 12 'manufacturing

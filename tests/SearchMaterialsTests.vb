@@ -45,6 +45,10 @@ Public Class DocumentTests
         Assert.Contains("<td style=""text-align:center;"">51</td>", page.Html)
         page.Post("ddlDisplay", "99")
         Assert.Equal(Range(51, 60), page.Codes())
+        page.Post("__EVENTTARGET", "ddlMaterialDept", "ddlMaterialDept", "2")
+        page.Post("__EVENTTARGET", "btnSearch", "RdoSearch", "1", "txtMaterialCode", "M")
+        page.Post("ddlDisplay", "2")
+        Assert.Equal(Range(51, 60), page.Codes())
     End Sub
 
     <Fact>
