@@ -90,7 +90,7 @@ Partial Public Class Inventory_SearchMaterials
         If headHQOrBranch = 1 Then
             Dim vTable As New DataTable
             Dim url As String = ""
-            url = "./" & requestFormID & ".aspx?Action=" & 2 & pms_url
+            url = "./" & requestFormID & ".aspx?Action=" & ActionForm.LoadNewDocument & pms_url
             Dim List_shopIPConection As List(Of ClsWebInventory.IPConnection_Data) = New List(Of ClsWebInventory.IPConnection_Data)()
 
             Select Case documentTypeID
@@ -274,7 +274,7 @@ Partial Public Class Inventory_SearchMaterials
         startPage = 0
         endPage = 0
         totalRecord = 0
-        url_Action = "./" & requestFormID & ".aspx?selMaterial=1&ModeEdit=1&Action=" & 2 & pms_url
+        url_Action = "./" & requestFormID & ".aspx?selMaterial=1&ModeEdit=1&Action=" & ActionForm.LoadNewDocument & pms_url
         temp = ""
         Dim bg As Integer = 0
         'creating lists table
