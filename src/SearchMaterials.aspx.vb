@@ -291,7 +291,7 @@ Partial Public Class Inventory_SearchMaterials
 
         If objData.Count > 0 Then
             rowCount = objData.Count
-            pageCount = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(rowCount / recordPerPage)))
+            pageCount = Math.Ceiling(rowCount / recordPerPage)
             If ddlDisplay > pageCount Then
                 ddlDisplay = pageCount
                 curPage = (pageCount - 1) * recordPerPage
@@ -314,8 +314,8 @@ Partial Public Class Inventory_SearchMaterials
                     bg = 0
                 End If
                 strList.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
-                strList.Append("<td><a href=""#"" onclick=""javascript:" & HttpUtility.HtmlAttributeEncode(OpenerNavigateScript(url_Action & "&DocumentID=" & Request.QueryString("DocumentID") & "&DocumentShopID=" & Request.QueryString("DocumentShopID") & "&MaterialID=" & objData.Item(i).MaterialID & "&MaterialCode=" & objData.Item(i).MaterialCode & "&MaterialVAT=" & objData.Item(i).MaterialTypeID & "&MaterialUnitID=" & objData.Item(i).AddUnitLargeID)) & """>" & HttpUtility.HtmlEncode(Convert.ToString(objData.Item(i).MaterialCode)) & "</a></td>")
-                strList.Append("<td>" & HttpUtility.HtmlEncode(Convert.ToString(objData.Item(i).MaterialName)) & "</td>")
+                strList.Append("<td><a href=""#"" onclick=""javascript:" & HttpUtility.HtmlAttributeEncode(OpenerNavigateScript(url_Action & "&DocumentID=" & Request.QueryString("DocumentID") & "&DocumentShopID=" & Request.QueryString("DocumentShopID") & "&MaterialID=" & objData.Item(i).MaterialID & "&MaterialCode=" & objData.Item(i).MaterialCode & "&MaterialVAT=" & objData.Item(i).MaterialTypeID & "&MaterialUnitID=" & objData.Item(i).AddUnitLargeID)) & """>" & HttpUtility.HtmlEncode(objData.Item(i).MaterialCode) & "</a></td>")
+                strList.Append("<td>" & HttpUtility.HtmlEncode(objData.Item(i).MaterialName) & "</td>")
                 strList.Append("</tr>")
             Next
         End If
